@@ -65,7 +65,7 @@ Public Class frmBase
 				Case OperacoesUser.Mesas
 					' Each screen is created on first use and reused on later passes. All are
 					' disposed after the loop.
-					If SelMesa Is Nothing Then SelMesa = New frmMesas
+					If SelMesa Is Nothing Then SelMesa = New frmMesas(True)
 					' valores a enviar ao controlo
 					With SelMesa
 						.AppInfo = AppInfo
@@ -97,7 +97,7 @@ Public Class frmBase
 					' opened from.
 					BeginState = OperacoesUser.Mesas
 				Case OperacoesUser.Produtos
-					If SelProduto Is Nothing Then SelProduto = New frmProduto
+					If SelProduto Is Nothing Then SelProduto = New frmProduto(True)
 					With SelProduto
 						.AppInfo = AppInfo
 						.AppProdutos = AppProdutos
@@ -117,7 +117,7 @@ Public Class frmBase
 					End With
 					BeginState = OperacoesUser.Produtos
 				Case OperacoesUser.Conta
-					If SelConta Is Nothing Then SelConta = New frmConta
+					If SelConta Is Nothing Then SelConta = New frmConta(True)
 					NCouCalls += 1
 					With SelConta
 						.AppMesas = AppMesas

@@ -93,6 +93,13 @@ Public Class frmListaCfg
         Ok = True
         ' Zero-based: picking the third entry gives LinhaSel 2, which is configuration 3.
         LinhaSel = ListaCfgs.SelectedIndex
+        ' The station's files: station 0 has no suffix, station n has n as "01", "02"...
+        Lista.LinhaSel = LinhaSel
+        If LinhaSel > 0 Then
+            Lista.FileConfigurar = "CFGPOSTO" & LinhaSel.ToString("00") & ".txt"
+            Lista.FileMesas = "CFGME" & LinhaSel.ToString("00") & ".txt"
+            Lista.FileProdutos = "CFGTX" & LinhaSel.ToString("00") & ".txt"
+        End If
 
         Close()
     End Sub

@@ -205,7 +205,7 @@ Public Class frmProduto
         Dim VBotao As Integer
         Dim copyitm As ControloItens
         Dim bret As Boolean
-        prdindex = AppProdutos.PaginaItem(Pagina).PrimeiroItem
+        prdindex = AppProdutos(Pagina).PrimeiroItem
         For VBotao = 0 To AppProdutos.MaximoProdutosPagina - 1
             ' Buttons are fetched by position, so this relies on ConfigInicial having added them
             ' in row-major order as the only controls in DonoProduto.
@@ -250,7 +250,7 @@ Public Class frmProduto
             ' page again.
             EnableEventChange = False
             ' Groups are numbered from 1, list items from 0.
-            Me.Lista_Produto.SelectedIndex = AppProdutos.PaginaItem(Pagina).IndiceGrupo - 1
+            Me.Lista_Produto.SelectedIndex = AppProdutos(Pagina).IndiceGrupo - 1
             EnableEventChange = True
         End With
 

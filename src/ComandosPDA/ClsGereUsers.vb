@@ -38,7 +38,7 @@ Public Class ClsGereUsers
             Return m_Status
         End Get
     End Property
-    Public ReadOnly Property Message() As Boolean
+    Public ReadOnly Property Message() As String
         Get
             Return m_Message
         End Get
