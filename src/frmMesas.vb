@@ -284,7 +284,6 @@ Public Class frmMesas
                         AppButton = AppPanel.Controls(0)
                         AppButton.Text = Me.AppMesas.GetMesa(iMesa).NomeBotao
                         ' The current table takes precedence and skips both database queries.
-                        ' Occupied and locked tables get the same colour.
                         If iMesa = Me.AppMesas.MesaActual Then
                             AppPanel.BackColor = Me.AppInfo.CorMesaActual
                         Else
@@ -292,7 +291,7 @@ Public Class frmMesas
                                 AppPanel.BackColor = Me.AppInfo.CorMesaOcupada
                             Else
                                 If Me.AppMesas.MesaBloqueada(iMesa, AppSQLConnection) Then
-                                    AppPanel.BackColor = Me.AppInfo.CorMesaOcupada
+                                    AppPanel.BackColor = Me.AppInfo.CorMesaBloqueada
                                 Else
                                     AppPanel.BackColor = Me.AppInfo.CorMesaLivre
                                 End If
