@@ -321,10 +321,14 @@ Friend Class clsImpPedidoDos
                     ' already marked untouched.
                     SQL = "UPDATE MesaPedidoLinha SET StatusLinPM = 0 " & _
                           " WHERE StatusLinPM = 1 AND IdLinPM = " & IDLinha
-                    With cmd
+                    ' cmd's connection still holds the open reader rs, so the update goes on a
+                    ' connection of its own.
+                    With New SqlClient.SqlCommand(SQL, New SqlClient.SqlConnection(m_sConnect))
+                        .Connection.Open()
                         .CommandText = SQL
                         .CommandType = CommandType.Text
                         .ExecuteNonQuery()
+                        .Connection.Close()
                     End With
                 End If
 
