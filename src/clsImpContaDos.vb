@@ -597,8 +597,8 @@ Friend Class clsImpContaDos
                     i = InStr(j + 1, slinha, "»")
                     ' If a « has no closing », everything from it onward is copied literally.
                     If i = 0 Then
-                        'copia a parte restante
-                        CadeiaFinal = CadeiaFinal & Mid(slinha, j)
+                        'copia a parte restante (after the loop, from k)
+                        k = j
                         j = 0
                     Else
                         CadeiaCodigo = Mid(slinha, j + 1, i - j - 1)

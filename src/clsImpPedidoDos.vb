@@ -463,7 +463,8 @@ TrataErro:
                 stextoantes = Mid(slinha, SeparadorUlt, Separador1 - SeparadorUlt)
                 Separador2 = InStr(Separador1 + 1, slinha, "»", CompareMethod.Binary)
                 If Separador2 = 0 Then
-                    stextoantes = stextoantes & Mid(slinha, Separador1)
+                    ' the rest, from the «, is appended after the loop
+                    SeparadorUlt = Separador1
                     Separador1 = 0
                 Else
                     sCampo = Mid(slinha, Separador1 + 1, Separador2 - Separador1 - 1)

@@ -57,7 +57,158 @@ Public Class EcransTests
         Loop
     End Sub
 
-    ''' <summary>Mesa 1, then two coffees and a soup with its second option.</summary>
+    Private Shared Sub Clicar(ByVal c As Control)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty})
+    End Sub
+
+    Private Shared Function Valores(ByVal Linha As Object()) As String()
+        Return Linha.Select(Function(v) If(TypeOf v Is Decimal, CDec(v).ToString("0.##"), Convert.ToString(v))).ToArray()
+    End Function
+
+    ''' <summary>The table at that place of the first page, then straight to its bill.</summary>
+    Private Shared Sub AbrirConta(ByVal d As Dialogos, ByVal Posicao As Integer)
+        d.Responder(Of frmMesas)(Sub(f) BotaoMesa(f, Posicao).PerformClick())
+        d.Responder(Of frmProduto)(Sub(f) f.Botao_Conta.PerformClick())
+    End Sub
+
+    <Fact>
+    Public Sub Entrar_SenhaErradaRecusada_ACertaAbreAsMesasDoUtilizador()
+        Using Amb As New Ambiente(), d As New Dialogos
+            Dim Utilizador As String = ""
+            d.Responder(Of frmListaCfg)(Sub(f) f.Botao_Sel.PerformClick())
+            d.Responder(Of frmUsers)(Sub(f)
+                                         f.ListaUsers.SelectedIndex = 1
+                                         f.Botao_Sel.PerformClick()
+                                         f.Botao_Sel.PerformClick()
+                                     End Sub)
+            d.Responder(Of frmValor)(Sub(f)
+                                         Teclar(f, "1111")
+                                         f.Botao_OK.PerformClick()
+                                     End Sub)
+            d.Responder(Of frmValor)(Sub(f)
+                                         Teclar(f, "4321")
+                                         f.Botao_OK.PerformClick()
+                                     End Sub)
+            d.Responder(Of frmMesas)(Sub(f)
+                                         Utilizador = f.Botao_Usr.Text
+                                         f.Botao_Usr.PerformClick()
+                                     End Sub)
+            d.Responder(Of frmUsers)(Sub(f) f.Botao_sair.PerformClick())
+            Dim Janela As New frmMain(Amb.Pasta)
+            Janela.Show()
+            Application.DoEvents()
+            Janela.BtEntrar.PerformClick()
+            Assert.Equal(0, d.Pendentes)
+            Assert.Equal({"SENHA INVÁLIDA"}, d.Mensagens)
+            Assert.Equal("USER:RUI", Utilizador)
+            Assert.True(Janela.Visible)
+            Janela.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Mesas_CoresPaginasEscolhaEMudancaDeUtilizador()
+        Using Amb As New Ambiente(), d As New Dialogos
+            Dim P As New Programa(Amb)
+            Dim Cores As New List(Of Drawing.Color)
+            Dim Textos As New List(Of String)
+            d.Responder(Of frmMesas)(Sub(f)
+                                         Cores.AddRange({f.DonoMesas.BackColor, f.DonoMesas.Controls(0).BackColor, f.DonoMesas.Controls(1).BackColor, f.DonoMesas.Controls(3).BackColor})
+                                         Clicar(f.Pag_Seg)
+                                         Textos.Add(BotaoMesa(f, 0).Text & "/" & f.DonoMesas.Controls(2).Visible & "/" & f.Lista_Mesas.Text)
+                                         f.Lista_Mesas.SelectedIndex = 1
+                                         BotaoMesa(f, 0).PerformClick()
+                                     End Sub)
+            d.Responder(Of frmProduto)(Sub(f)
+                                           Textos.Add(f.Text)
+                                           f.Botao_Conta.PerformClick()
+                                       End Sub)
+            d.Responder(Of frmConta)(Sub(f) f.Bt_Mesa.PerformClick())
+            d.Responder(Of frmMesas)(Sub(f)
+                                         Cores.Add(f.DonoMesas.Controls(0).BackColor)
+                                         f.AppMesas.Operacional = False
+                                         BotaoMesa(f, 1).PerformClick()
+                                         f.Botao_Usr.PerformClick()
+                                     End Sub)
+            Dim Base As frmBase = P.Base()
+            Base.ShowDialog()
+            Assert.Equal(0, d.Pendentes)
+            ' free, occupied (Mesa 2), blocked (Mesa 4), then the current table
+            Assert.Equal({Cores(0), Drawing.Color.Blue, Drawing.Color.Red, Drawing.Color.White}, Cores.Skip(1))
+            Assert.Equal({"MESA 7/False/SALA", "MESA:BALCAO 1"}, Textos)
+            Assert.Equal("COMANDO NÃO AUTORIZADO" & Chr(13) & "Contacte o Seu Fornecedor", d.Mensagens.Single())
+            Assert.Equal(OperacoesUser.Utilizador, Base.ExitCode)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Produtos_PaginasENivelDePrecoDaMesa()
+        Using Amb As New Ambiente(), d As New Dialogos
+            Dim P As New Programa(Amb)
+            Dim Preco As String = ""
+            d.Responder(Of frmMesas)(Sub(f)
+                                         f.Lista_Mesas.SelectedIndex = 1
+                                         BotaoMesa(f, 0).PerformClick()
+                                     End Sub)
+            d.Responder(Of frmProduto)(Sub(f)
+                                           Clicar(f.Pag_Seg)
+                                           BotaoProduto(f, 0).PerformClick()
+                                           f.Lista_Produto.SelectedIndex = 2
+                                           BotaoProduto(f, 0).PerformClick()
+                                           f.Botao_Conta.PerformClick()
+                                       End Sub)
+            d.Responder(Of frmValor)(Sub(f)
+                                         Preco = f.LblPreco.Text
+                                         Teclar(f, "02")
+                                         f.Botao_OK.PerformClick()
+                                     End Sub)
+            d.Responder(Of frmValor)(Sub(f) f.Botao_OK.PerformClick())
+            d.Responder(Of frmConta)(Sub(f) f.Close())
+            P.Base().ShowDialog()
+            Assert.Equal(0, d.Pendentes)
+            ' BALCAO 1 prices at Pvp2: BIFE 11.00 plus 13% VAT, BOLO 3.20 although its own level is Pvp3
+            Assert.Equal("12.43 € x ", Preco)
+            Assert.Equal(2, P.Conta.NumeroLinhas)
+            Assert.Equal({"BIFE", "2", "12.43"}, {P.Conta.GetItem(1).Produto, P.Conta.GetItem(1).Qt.ToString(), P.Conta.GetItem(1).Pvp.ToString()})
+            Assert.Equal({"BOLO", "1", "3.20"}, {P.Conta.GetItem(2).Produto, P.Conta.GetItem(2).Qt.ToString(), P.Conta.GetItem(2).Pvp.ToString()})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Conta_LinhasRegistadasEPorRegistar_EliminarEVoltar()
+        Using Amb As New Ambiente(), d As New Dialogos
+            Dim P As New Programa(Amb)
+            Dim Vistos As New List(Of String)
+            d.Responder(Of frmMesas)(Sub(f) BotaoMesa(f, 1).PerformClick())
+            d.Responder(Of frmProduto)(Sub(f)
+                                           BotaoProduto(f, 0).PerformClick()
+                                           BotaoProduto(f, 2).PerformClick()
+                                           f.Botao_Conta.PerformClick()
+                                       End Sub)
+            d.Responder(Of frmValor)(Sub(f) f.Botao_OK.PerformClick())
+            d.Responder(Of frmValor)(Sub(f) f.Botao_OK.PerformClick())
+            d.Responder(Of frmConta)(Sub(f)
+                                         Esperar(f)
+                                         Vistos.Add(f.ViewConta.Items.Count & "/" & f.ViewPend.Items.Count & "/" & f.LblTotal.Text & "/" & f.Bt_Mesa.Enabled)
+                                         f.ViewPend.Items(0).Selected = True
+                                         Clicar(f.PicElim)
+                                         Vistos.Add(f.ViewPend.Items(0).Text & "/" & f.LblTotal.Text)
+                                         f.Bt_Produto.PerformClick()
+                                     End Sub)
+            d.Responder(Of frmProduto)(Sub(f) f.Botao_Conta.PerformClick())
+            d.Responder(Of frmConta)(Sub(f)
+                                         Esperar(f)
+                                         Vistos.Add(f.ViewPend.Items.Count.ToString())
+                                         f.Close()
+                                     End Sub)
+            P.Base().ShowDialog()
+            Assert.Equal(0, d.Pendentes)
+            ' Mesa 2 holds 1.40 + 11.30; CAFE 0.70 and SUMO 2.00 wait to be registered
+            Assert.Equal({"2/2/15.40 €/False", "SUMO/14.70 €", "1"}, Vistos)
+        End Using
+    End Sub
+
+    ''' <summary>Mesa 1, two coffees and a soup with its second option, registered.</summary>
     Private Shared Sub PedirCafesESopa(ByVal d As Dialogos)
         d.Responder(Of frmMesas)(Sub(f) BotaoMesa(f, 0).PerformClick())
         d.Responder(Of frmProduto)(Sub(f)
@@ -74,41 +225,86 @@ Public Class EcransTests
                                      f.Lista_Op.SelectedIndex = 1
                                      f.Botao_OK.PerformClick()
                                  End Sub)
+        d.Responder(Of frmConta)(Sub(f)
+                                     Esperar(f)
+                                     f.Bt_Save.PerformClick()
+                                     Esperar(f)
+                                     f.Close()
+                                 End Sub)
     End Sub
 
     <Fact>
-    Public Sub Registar_ImprimeUmTalaoPorLocalEMarcaAsLinhasEnviadas()
+    Public Sub Registar_GravaAsLinhasImprimeUmTalaoPorLocalEMarcaAsEnviadas()
         Using Amb As New Ambiente(), d As New Dialogos
             Dim P As New Programa(Amb)
             PedirCafesESopa(d)
-            d.Responder(Of frmConta)(Sub(f)
-                                         Esperar(f)
-                                         f.Bt_Save.PerformClick()
-                                         Esperar(f)
-                                         f.Bt_Imp.PerformClick()
-                                         f.bt_Ticket.PerformClick()
-                                     End Sub)
-            d.Responder(Of frmMesas)(Sub(f) f.Botao_sair.PerformClick())
             P.Base().ShowDialog()
             Assert.Equal(0, d.Pendentes)
             Assert.Empty(d.Mensagens)
-            Dim Linhas = Amb.Linhas("SELECT RefArtLinPM, QtArtLinPM, PvpArtLinPM, ObsLinPM, StatusLinPM, StContaLinPM FROM MesaPedidoLinha WHERE CodMesa = 'M01' ORDER BY IdLinPM")
-            Assert.Equal(2, Linhas.Count)
-            Assert.Equal("CAFE", Linhas(0)(0))
-            Assert.Equal(2D, Convert.ToDecimal(Linhas(0)(1)))
-            Assert.Equal("Com pao", Linhas(1)(3))
-            Assert.All(Linhas, Sub(l) Assert.Equal(0L, Convert.ToInt64(l(4))))
-            Assert.All(Linhas, Sub(l) Assert.Equal(1L, Convert.ToInt64(l(5))))
-            Dim Bar As String = File.ReadAllText(Path.Combine(Amb.Pasta, "Bar.prn"))
-            Dim Cozinha As String = File.ReadAllText(Path.Combine(Amb.Pasta, "Cozinha.prn"))
-            Assert.Contains("CAFE", Bar)
+            Dim Linhas = Amb.Linhas("SELECT RefArtLinPM, QtArtLinPM, ObsLinPM, StatusLinPM FROM MesaPedidoLinha WHERE CodMesa = 'M01' ORDER BY IdLinPM")
+            Assert.Equal({"CAFE", "2", "", "0"}, Valores(Linhas(0)))
+            Assert.Equal({"SOPA", "1", "Com pao", "0"}, Valores(Linhas(1)))
+            Dim Bar As String = File.ReadAllText(Path.Combine(Amb.Pasta, "Bar.prn")).Replace(vbCr, "")
+            Dim Cozinha As String = File.ReadAllText(Path.Combine(Amb.Pasta, "Cozinha.prn")).Replace(vbCr, "")
+            Assert.Contains("     2 CAFE", Bar)
             Assert.DoesNotContain("SOPA", Bar)
-            Assert.Contains("SOPA", Cozinha)
+            Assert.Contains("     1 SOPACom pao", Cozinha)
+            Assert.EndsWith("-----" & vbLf, Bar)
+            Assert.EndsWith("-----" & vbLf, Cozinha)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Registar_ComImpressaoNoServer_DeixaAMensagemTipo3EmVezDosTaloes()
+        Using Amb As New Ambiente(), d As New Dialogos
+            Dim P As New Programa(Amb)
+            P.Info.ImpServer = True
+            PedirCafesESopa(d)
+            P.Base().ShowDialog()
+            Assert.Equal(0, d.Pendentes)
+            Assert.False(File.Exists(Path.Combine(Amb.Pasta, "Bar.prn")))
+            Assert.Equal({"M01", "ANA", "3", "1", "S1"}, Valores(Amb.Linhas("SELECT MesaMsg, UserMsg, TipoMsg, PdaMsg, ServerMsg FROM MsgCmdTSS")(0)))
+            Assert.Equal(2, Amb.Linhas("SELECT * FROM MesaPedidoLinha WHERE CodMesa = 'M01' AND StatusLinPM = 1").Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ImprimirConta_ImprimeAContaDaMesaEMarcaAsLinhas()
+        Using Amb As New Ambiente(), d As New Dialogos
+            Dim P As New Programa(Amb)
+            AbrirConta(d, 1)
+            d.Responder(Of frmConta)(Sub(f)
+                                         Esperar(f)
+                                         f.Bt_Imp.PerformClick()
+                                         P.Info.ImpServer = True
+                                         f.Bt_Imp.PerformClick()
+                                         f.Close()
+                                     End Sub)
+            P.Base().ShowDialog()
+            Assert.Equal(0, d.Pendentes)
             Dim Conta As String = File.ReadAllText(Path.Combine(Amb.Pasta, "Conta.prn"))
-            Assert.Contains("3.90", Conta)
-            Dim Ticket = Amb.Linhas("SELECT MesaMsg, UserMsg, TipoMsg FROM MsgCmdTSS")
-            Assert.Single(Ticket)
-            Assert.Equal(1L, Convert.ToInt64(Ticket(0)(2)))
+            Assert.Contains("  2.00 Cafe                     1.40", Conta)
+            Assert.Contains("TOTAL                    12.70 EUR", Conta)
+            Assert.Equal(2, Amb.Linhas("SELECT * FROM MesaPedidoLinha WHERE CodMesa = 'M02' AND StContaLinPM = 1").Count)
+            Assert.Equal({"M02", "ANA", "2", "1"}, Valores(Amb.Linhas("SELECT MesaMsg, UserMsg, TipoMsg, PdaMsg FROM MsgCmdTSS")(0)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Ticket_DeixaAMensagemTipo1EVoltaAsMesas()
+        Using Amb As New Ambiente(), d As New Dialogos
+            Dim P As New Programa(Amb)
+            AbrirConta(d, 1)
+            d.Responder(Of frmConta)(Sub(f)
+                                         Esperar(f)
+                                         f.bt_Ticket.PerformClick()
+                                     End Sub)
+            d.Responder(Of frmMesas)(Sub(f) f.Botao_sair.PerformClick())
+            Dim Base As frmBase = P.Base()
+            Base.ShowDialog()
+            Assert.Equal(0, d.Pendentes)
+            Assert.Equal(OperacoesUser.Saida, Base.ExitCode)
+            Assert.Equal({"M02", "ANA", "1", "1", "S1"}, Valores(Amb.Linhas("SELECT MesaMsg, UserMsg, TipoMsg, PdaMsg, ServerMsg FROM MsgCmdTSS")(0)))
         End Using
     End Sub
 

@@ -54,4 +54,83 @@ Public Class ImpressaoTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Pcf_AlinhamentoLarguraFormatoEComandosDaImpressora()
+        Using Amb As New Ambiente(), d As New Dialogos
+            Escrever(Amb, "TESTE.txt", "PRINTER=Teste.prn", "CANCELMSG=1", "COND=015")
+            Escrever(Amb, "TESTE.pcf", "#C0:[«C01:D:5»][«C01:C:7»][«C01»]", "#C1:nunca", "#C0:«[COND]»x«[NADA]»", _
+                     "#L0:«V02:D:6:0.000»|«L01:E:4»|«Q01:D:3»", "#R0:«T01:D:8:0.00»«sem fim")
+            Dim Texto As String = Imprimir(Amb, "M02").Replace(vbCr, "")
+            ' without a colon the field has no code and prints 0, 40 wide
+            Assert.Contains("[  M02][  M02  ][0" & Space(39) & "]", Texto)
+            Assert.DoesNotContain("nunca", Texto)
+            Assert.Contains(Chr(15) & "x" & vbLf, Texto)
+            Assert.Contains(" 0.700|CAFE|  0" & vbLf, Texto)
+            Assert.EndsWith("   12.70«sem fim" & vbLf, Texto)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Conta_CopiasComONomeDeCadaUmaEModoResumo()
+        Using Amb As New Ambiente(), d As New Dialogos
+            Amb.Executar("INSERT INTO MesaPedidoLinha (CodMesa, RefArtLinPM, QtArtLinPM, PvpArtLinPM, DescLinPM, ObsLinPM, StatusLinPM) VALUES ('M02', 'CAFE', 1, 0.70, 'Cafe', 'curto', 0)")
+            Escrever(Amb, "TESTE.txt", "PRINTER=Teste.prn", "CANCELMSG=1", "RESUMO=1")
+            Escrever(Amb, "TESTE.pcf", "#V0:3", "#C0:«C03:E:10»", "#L0:«V01:D:3:0» «L05:E:20» «V03:D:6:0.00»", "#R0:=«T01:D:6:0.00»")
+            Dim Texto As String = Imprimir(Amb, "M02").Replace(vbCr, "")
+            Assert.Matches("^Original  \n(.*\n){3}Duplicado \n(.*\n){3}Triplicado\n", Texto)
+            ' the three coffees at 0.70 print as one line, with one of their notes
+            Assert.Contains("  3 Cafe/curto             2.10", Texto)
+            Assert.Equal(3, Texto.Split({"= 13.40"}, StringSplitOptions.None).Length - 1)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LinhasConta_TotalArredondaAoParEEstadoDeImpressao()
+        Dim l As LinhasConta
+        l.Qt = 3 : l.Pvp = 0.415D
+        Assert.Equal(1.24D, l.Total())
+        l.Local1 = -1 : l.Local2 = 0
+        Assert.Equal(-1, l.StatusImp())
+        l.Local2 = 3
+        Assert.Equal(1, l.StatusImp())
+    End Sub
+
+    <Fact>
+    Public Sub PrecoProduto_NivelDaMesaDoProdutoOuDoPosto()
+        Dim p As ListaProdutos
+        p.Pvp1 = 1 : p.Pvp2 = 2 : p.Pvp3 = 3 : p.Pvp4 = 4 : p.PMC = 8
+        p.Preco = TiposPrecosToqueSeguro.PrecoPosto
+        Assert.Equal(2D, p.PrecoProduto(TiposPrecosToqueSeguro.PrecoPosto, TiposPrecosToqueSeguro.Pvp2))
+        p.Preco = TiposPrecosToqueSeguro.Pvp4
+        Assert.Equal(4D, p.PrecoProduto(TiposPrecosToqueSeguro.PrecoPosto, TiposPrecosToqueSeguro.Pvp2))
+        Assert.Equal(3D, p.PrecoProduto(TiposPrecosToqueSeguro.Pvp3, TiposPrecosToqueSeguro.Pvp2))
+        Assert.Equal(8D, p.PrecoProduto(TiposPrecosToqueSeguro.PMC, TiposPrecosToqueSeguro.Pvp2))
+    End Sub
+
+    <Fact>
+    Public Sub Teclado_ZeroInicialLimparPontoDecimalEOpcoes()
+        Using d As New Dialogos
+            Dim Lidos As New List(Of String)
+            Dim Janela As New frmValor("SOPA", Drawing.ContentAlignment.TopRight, False, "Sem sal;;Com pao")
+            d.Responder(Of frmValor)(Sub(f)
+                                         Lidos.AddRange(f.Lista_Op.Items.Cast(Of String)())
+                                         f.Tecla_0.PerformClick()
+                                         f.Tecla_1.PerformClick()
+                                         f.Tecla_CL.PerformClick()
+                                         f.Tecla_0.PerformClick()
+                                         f.Tecla_2.PerformClick()
+                                         f.Tecla_P.PerformClick()
+                                         f.Tecla_5.PerformClick()
+                                         Lidos.Add(f.Visor.Text)
+                                         f.Lista_Op.SelectedIndex = 2
+                                         f.Botao_OK.PerformClick()
+                                     End Sub)
+            Janela.ShowDialog()
+            Assert.Equal({"Sem sal", "", "Com pao", "2.5"}, Lidos)
+            Assert.True(Janela.Ok)
+            Assert.Equal("2.5", Janela.StrValor)
+            Assert.Equal("Com pao", Janela.TextoExtra)
+        End Using
+    End Sub
+
 End Class
