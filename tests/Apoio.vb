@@ -21,7 +21,7 @@ Public Class Ambiente
         Dim Origem As String = AppDomain.CurrentDomain.BaseDirectory
         Pasta = Path.Combine(Path.GetTempPath(), "pridalor-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(Pasta, "Rede"))
-        For Each Padrao As String In {"*.txt", "*.TXT", "*.pcf", "*.sql"}
+        For Each Padrao As String In {"*.txt", "*.pcf", "*.sql"}
             For Each f As String In Directory.GetFiles(Origem, Padrao)
                 File.Copy(f, Path.Combine(Pasta, Path.GetFileName(f)), True)
             Next
@@ -38,6 +38,7 @@ Public Class Ambiente
             Definir("PWD", Senha)
         Else
             Definir("SERVER", "127.0.0.1,1")
+            Definir("TIMEOUT", "2")
         End If
         Definir("REDE", Path.Combine(Pasta, "Rede"))
     End Sub

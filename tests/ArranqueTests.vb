@@ -99,15 +99,21 @@ Public Class ArranqueTests
         End Using
     End Sub
 
+    ''' <summary>The program folder without its station files, and InstSS.txt read.</summary>
+    Private Shared Function SemFicheirosDosPostos(ByVal Amb As Ambiente) As ClsGetConnection
+        For Each f As String In Directory.GetFiles(Amb.Pasta, "CFG*")
+            File.Delete(f)
+        Next
+        Dim Cfg As New ClsGetConnection(Amb.Pasta)
+        Cfg.GetConnection("InstSS.txt")
+        Return Cfg
+    End Function
+
     <Fact>
     Public Sub Importar_CopiaCfgEOsFicheirosDeCadaPosto()
         Using Amb As New Ambiente(False)
-            For Each f As String In Directory.GetFiles(Amb.Pasta, "CFG*")
-                File.Delete(f)
-            Next
             File.AppendAllText(Path.Combine(Amb.Pasta, "Rede", "CFGTX01.txt"), "BEBIDAS             CHA                 CHA                 0 2 " & vbCrLf)
-            Dim Cfg As New ClsGetConnection(Amb.Pasta)
-            Cfg.GetConnection("InstSS.txt")
+            Dim Cfg As ClsGetConnection = SemFicheirosDosPostos(Amb)
             Assert.True(Cfg.CopiarCfg(Amb.Pasta))
             For Each Nome As String In {"CFG.txt", "CFGPOSTO.txt", "CFGME.txt", "CFGTX.txt", "CFGPOSTO01.txt", "CFGME01.txt", "CFGTX01.txt"}
                 Assert.True(File.Exists(Path.Combine(Amb.Pasta, Nome)), Nome)
@@ -119,20 +125,16 @@ Public Class ArranqueTests
     <Fact>
     Public Sub Importar_PorTipo_SoCopiaOsFicheirosDoTipo()
         Using Amb As New Ambiente(False)
-            For Each f As String In Directory.GetFiles(Amb.Pasta, "CFG*")
-                File.Delete(f)
-            Next
-            Dim Cfg As New ClsGetConnection(Amb.Pasta)
-            Cfg.GetConnection("InstSS.txt")
-            ' 1: CFGPOSTO and CFGTX; 2: CFGPOSTO and CFGME
-            Cfg.TipoImportacao = 1
-            Assert.True(Cfg.CopiarLinhaCFG(Amb.Pasta, "01"))
+            ' TIP_I 1: CFGPOSTO and CFGTX; 2: CFGPOSTO and CFGME
+            Amb.Definir("TIP_I", "1")
+            Dim Cfg As ClsGetConnection = SemFicheirosDosPostos(Amb)
+            Assert.True(Cfg.CopiarCfg(Amb.Pasta))
             Assert.True(File.Exists(Path.Combine(Amb.Pasta, "CFGTX01.txt")))
             Assert.False(File.Exists(Path.Combine(Amb.Pasta, "CFGME01.txt")))
+            Assert.False(File.Exists(Path.Combine(Amb.Pasta, "CFGME.txt")))
             Cfg.TipoImportacao = 2
-            Assert.True(Cfg.CopiarLinhaCFG(Amb.Pasta, ""))
-            Assert.True(File.Exists(Path.Combine(Amb.Pasta, "CFGME.txt")))
-            Assert.False(File.Exists(Path.Combine(Amb.Pasta, "CFGTX.txt")))
+            Assert.True(Cfg.CopiarLinhaCFG(Amb.Pasta, "01"))
+            Assert.True(File.Exists(Path.Combine(Amb.Pasta, "CFGME01.txt")))
         End Using
     End Sub
 

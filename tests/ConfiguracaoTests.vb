@@ -66,7 +66,7 @@ Public Class ConfiguracaoTests
             Assert.Equal("POSTO 1 - BAR", Cfg.TextoConfiguracao(2))
             Assert.Equal("#N/D#", Cfg.TextoConfiguracao(3))
             Assert.Equal("CFGPOSTO.txt", Cfg.FileConfigurar)
-            File.Delete(Path.Combine(Amb.Pasta, "CFG.TXT"))
+            File.Delete(Path.Combine(Amb.Pasta, "CFG.txt"))
             Assert.False(Cfg.CarregaConfiguracoes())
             Assert.Equal(0, Cfg.NumeroLinhas)
         End Using
