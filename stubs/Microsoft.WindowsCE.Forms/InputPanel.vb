@@ -2,6 +2,5 @@
 ' that desktop machines lack. frmValor's designer only creates it; it shows nothing here.
 Namespace Microsoft.WindowsCE.Forms
     Public Class InputPanel
-        Inherits System.ComponentModel.Component
     End Class
 End Namespace
