@@ -87,6 +87,15 @@ Public Class DadosTests
         End Using
     End Sub
 
+    ''' <summary>Three juices for the bar, and an ice cream with no print location and no note.</summary>
+    Private Shared Sub PorRegistar(ByVal c As ClsConta)
+        Dim Linha As LinhasConta
+        Linha.Produto = "SUMO" : Linha.Designacao = "SUMO" : Linha.Qt = 3 : Linha.Pvp = 2D : Linha.Local1 = 2
+        c.Add(Linha)
+        Linha.Produto = "GELADO" : Linha.Designacao = "GELADO" : Linha.Qt = 1 : Linha.Pvp = 2.8D : Linha.Local1 = 0
+        c.Add(Linha)
+    End Sub
+
     <Fact>
     Public Sub Conta_LeAContaDaMesaESomaAsLinhasPorRegistar()
         Using Amb As New Ambiente(), d As New Dialogos
@@ -94,11 +103,7 @@ Public Class DadosTests
             Assert.True(c.LoadConta("M02"))
             Assert.Equal(2, c.NumeroLinhasConta)
             Assert.Equal("Bife da Casa", c.GetItemConta(2).Designacao)
-            Dim Linha As LinhasConta
-            Linha.Produto = "SUMO" : Linha.Designacao = "SUMO" : Linha.Qt = 3 : Linha.Pvp = 2D : Linha.Local1 = 2
-            c.Add(Linha)
-            Linha.Produto = "GELADO" : Linha.Designacao = "GELADO" : Linha.Qt = 1 : Linha.Pvp = 2.8D : Linha.Local1 = 0
-            c.Add(Linha)
+            PorRegistar(c)
             ' 1.40 + 11.30 registered, 6.00 + 2.80 pending
             Assert.Equal(21.5D, c.TotalConta())
             c.Remove(1)
@@ -112,11 +117,7 @@ Public Class DadosTests
         Using Amb As New Ambiente(), d As New Dialogos
             Dim c As New ClsConta(Amb.Ligacao, "RUI", 4)
             c.LoadConta("M03")
-            Dim Linha As LinhasConta
-            Linha.Produto = "SUMO" : Linha.Designacao = "SUMO" : Linha.Qt = 3 : Linha.Pvp = 2D : Linha.Local1 = 2
-            c.Add(Linha)
-            Linha.Produto = "GELADO" : Linha.Designacao = "GELADO" : Linha.Qt = 1 : Linha.Pvp = 2.8D : Linha.Local1 = 0 : Linha.Observacoes = Nothing
-            c.Add(Linha)
+            PorRegistar(c)
             Assert.True(c.RegistarPedido())
             Assert.Equal(0, c.NumeroLinhas)
             Dim Linhas = Amb.Linhas("SELECT RefArtLinPM, StatusLinPM, OrigemLinPM, ControloUser, ObsLinPM FROM MesaPedidoLinha WHERE CodMesa = 'M03' ORDER BY IdLinPM")
