@@ -347,6 +347,7 @@ Friend Class clsImpPedidoDos
                     MsgBox("MENSAGEM ENVIDADA COM SUCESSO", MsgBoxStyle.OkOnly)
                 End If
             End With
+            ImprimePedido = True
 
         End If
 

@@ -41,7 +41,7 @@ Public Class ImpressaoTests
             Dim Id As Integer = CInt(Amb.Linhas("SELECT MAX(IdLinPM) FROM MesaPedidoLinha")(0)(0))
             Dim Pedido As New clsImpPedidoDos(Amb.Ligacao, Amb.Pasta)
             Pedido.AppUso = Comando(Amb)
-            Pedido.ImprimePedido("COZINHA", 1, "SOPA", "Sopa do Dia", "Sem sal", Mesa(Amb, "M05"), 2, Id)
+            Assert.True(Pedido.ImprimePedido("COZINHA", 1, "SOPA", "Sopa do Dia", "Sem sal", Mesa(Amb, "M05"), 2, Id))
             Assert.Empty(d.Mensagens)
             Dim Talao As String = File.ReadAllText(Path.Combine(Amb.Pasta, "Cozinha.prn"))
             Assert.Contains("ANULAR Mesa 5", Talao)
@@ -51,6 +51,10 @@ Public Class ImpressaoTests
             Assert.Equal(0L, Convert.ToInt64(Amb.Linhas("SELECT StatusLinPM FROM MesaPedidoLinha WHERE IdLinPM = " & Id)(0)(0)))
             Pedido.ImprimePedido("COZINHA", 0, "SOPA", "Sopa do Dia", "", Mesa(Amb, "M05"), 1, 0)
             Assert.Contains("PEDIDO Mesa 5", File.ReadAllText(Path.Combine(Amb.Pasta, "Cozinha.prn")))
+            ' a model with no files prints nothing and answers False
+            File.Delete(Path.Combine(Amb.Pasta, "Cozinha.prn"))
+            Assert.False(Pedido.ImprimePedido("NENHUM", 0, "SOPA", "Sopa do Dia", "", Mesa(Amb, "M05"), 1, 0))
+            Assert.Empty(Directory.GetFiles(Amb.Pasta, "*.prn"))
         End Using
     End Sub
 
