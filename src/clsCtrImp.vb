@@ -511,6 +511,7 @@ L0:
 
         Catch ex As Exception
 
+            If Not fs Is Nothing Then fs.Close()
             bOk = False
             ' The exception text is prefixed so the caller can tell a file failure from a bad code
             ' line.

@@ -256,6 +256,7 @@ Friend Class clsImpContaDos
             EnviarMsgImprimirConta = True
 
         Catch oExept2 As SQlclient.SQLException
+            Conn.Close()
             m_Message = "Falha ao registar pedido:" & oExept2.Message
             EnviarMsgImprimirConta = False
             Exit Function
@@ -278,7 +279,7 @@ Friend Class clsImpContaDos
 
         Try
             ' The opened connection is kept in m_Conn. The later "Conn" references read this
-            ' through the property.
+            ' through the property. It is closed before every return.
             m_Conn = New SqlClient.SqlConnection(sConnect)
             m_Conn.Open()
         Catch oExept2 As SqlClient.SqlException
@@ -297,6 +298,7 @@ Friend Class clsImpContaDos
             .Path = Path
             ' Returns without setting Message on this failure.
             If Not .LoadImpressora(Me.Modelo) Then
+                m_Conn.Close()
                 Return False
             End If
 
@@ -327,7 +329,10 @@ Friend Class clsImpContaDos
             m_Message = "Falha ao Abrir Ficheiro de Configuração:" & oExcept.Message
         End Try
 
-        If Not ImprimirConta Then Return False
+        If Not ImprimirConta Then
+            m_Conn.Close()
+            Return False
+        End If
 
         Do
             Try
@@ -376,6 +381,7 @@ Friend Class clsImpContaDos
 
         If Not ImprimirConta Then
 
+            m_Conn.Close()
             Return False
         End If
 
@@ -389,6 +395,7 @@ Friend Class clsImpContaDos
             m_LinhaPrint = New IO.StreamWriter(LinhaCFG, False, System.Text.Encoding.Default)
         Catch oExcep As System.IO.IOException
             m_Message = "Falha ao criar Ficheiro de saída:" & oExcep.Message
+            m_Conn.Close()
             Return False
         End Try
 
@@ -434,6 +441,8 @@ Friend Class clsImpContaDos
             Catch oExcept As System.Exception
                 ImprimirConta = False
                 m_Message = "Falha no Comando de Pesquisa:" & oExcept.Message
+                m_LinhaPrint.Close()
+                m_Conn.Close()
                 Return False
             End Try
             ' TotalDoc is reset here, so a «T01» field in the header prints 0. In the footer it
@@ -467,6 +476,8 @@ Friend Class clsImpContaDos
                     m_Message = "Falha Ler Linha:" & oExc.Message
                     ImprimirConta = False
 
+                    m_LinhaPrint.Close()
+                    m_Conn.Close()
                     Return False
                 End Try
 
@@ -531,6 +542,7 @@ Friend Class clsImpContaDos
                 End If
             End With
 
+        m_Conn.Close()
         Return ImprimirConta
 
     End Function

@@ -284,8 +284,8 @@ Friend Class clsImpPedidoDos
             'Processar Linhas LINHAS
             While rs.Read
                 lin.RefProduto = rs.GetValue(rs.GetOrdinal("RefProduto"))
-                lin.DescProduto = rs.GetValue(rs.GetOrdinal("DescProduto"))
-                lin.UnidProduto = rs.GetValue(rs.GetOrdinal("UnidProduto"))
+                lin.DescProduto = "" & rs.GetValue(rs.GetOrdinal("DescProduto"))
+                lin.UnidProduto = "" & rs.GetValue(rs.GetOrdinal("UnidProduto"))
                 ' Quantity and line text come from the caller, not from the database.
                 lin.Qt = Quantidade
                 lin.DescLinha = DescLinha
@@ -350,12 +350,15 @@ Friend Class clsImpPedidoDos
             ImprimePedido = True
 
         End If
+        db.Close()
+        m_Ok = ImprimePedido
 
         Exit Function
 
 TrataErro:
         MsgBox("FALHA AO IMPRIMIR PEDIDO" & Chr(13) & "DESTINO: " & linPrint)
-        m_LinhaPrint.Close()
+        If Not m_LinhaPrint Is Nothing Then m_LinhaPrint.Close()
+        If Not db Is Nothing Then db.Close()
         m_Ok = False
         m_Message = Err.Description
     End Function
@@ -759,6 +762,7 @@ TrataErro:
             EnviarMsgPedidoGlobal = True
 
         Catch sqlEx As SqlClient.SqlException
+            db.Close()
             m_Message = "Falha ao registar pedido:" & sqlEx.Message
             EnviarMsgPedidoGlobal = False
         End Try
@@ -866,7 +870,7 @@ TrataErro:
                     ' path is built from Impressora.TmpPrint. The local Modelo hides the Modelo
                     ' property, which PrepararModelo sets.
                     Modelo = Me.AppInfo.ModeloLocal(Local)
-                    Me.PrepararModelo(Modelo, Local)
+                    If Not Me.PrepararModelo(Modelo, Local) Then GoTo TrataErro
 
                     'Ficheiro para ser utilizado no spool de impressão
                     linPrint = Path & "\" & Impressora.TmpPrint
@@ -927,8 +931,8 @@ TrataErro:
         If LstLinhas.Length > 0 Then
             ' The leading 0 absorbs the comma before the first id, so ", 12, 15" gives IN (0, 12,
             ' 15). Lines are marked only after every slip has been copied; an error jumps to
-            ' TrataErro before this point, no line is marked and the whole order is selected again
-            ' next time.
+            ' TrataErro before this point, as does a location whose model does not load, no line is
+            ' marked and the whole order is selected again next time.
             SQL = "UPDATE MesaPedidoLinha SET StatusLinPM = 0 " & _
                 " WHERE StatusLinPM = 1 AND IdLinPM IN (0" & LstLinhas & ")"
             With cmd
@@ -939,11 +943,13 @@ TrataErro:
             End With
         End If
 
+        db.Close()
         Return True
 
 TrataErro:
         MsgBox("FALHA AO IMPRIMIR PEDIDO" & Chr(13) & "DESTINO: " & linPrint & Chr(13) & Err.Description)
-        m_LinhaPrint.Close()
+        If Not m_LinhaPrint Is Nothing Then m_LinhaPrint.Close()
+        If Not db Is Nothing Then db.Close()
         Return False
 
     End Function
@@ -1007,12 +1013,14 @@ TrataErro:
             Loop Until Linha Is Nothing
             wsObj.Close()
 
+        Else
+            Return False
         End If
 
         Return True
 
 TrataErro:
-        wsObj.Close()
+        If Not wsObj Is Nothing Then wsObj.Close()
         MsgBox("ERRO A CARREGAR FICHEIRO DE CONFIGURAÇÕES")
         Return False
 

@@ -59,6 +59,16 @@ Public Class Ambiente
         End Get
     End Property
 
+    ''' <summary>
+    ''' The same with a pool of one connection: a class that leaves its connection open makes the
+    ''' next opening wait out the timeout and fail.
+    ''' </summary>
+    Public ReadOnly Property LigacaoUnica() As String
+        Get
+            Return Ligacao & "Max Pool Size=1;"
+        End Get
+    End Property
+
     ''' <summary>The rows of a query on the database, each as its columns' values.</summary>
     Public Function Linhas(ByVal Sql As String) As List(Of Object())
         Dim R As List(Of Resultado) = Base.Executar(Sql, New Dictionary(Of String, Object))

@@ -22,6 +22,8 @@ Public Class ImpressaoTests
         Return c
     End Function
 
+    Private Const SemServidor As String = "SERVER=127.0.0.1,1;DATABASE=x;User ID=sa;PWD=x;CONNECT TIMEOUT=2;"
+
     Private Shared Function Escrever(ByVal Amb As Ambiente, ByVal Nome As String, ByVal ParamArray Linhas() As String) As String
         File.WriteAllLines(Path.Combine(Amb.Pasta, Nome), Linhas)
         Return Nome
@@ -31,6 +33,7 @@ Public Class ImpressaoTests
         Dim Conta As New clsImpContaDos(Amb.Pasta)
         Conta.AppUso = Comando(Amb)
         Assert.True(Conta.ImprimirConta(Amb.Ligacao, Mesa(Amb, CodMesa), "TESTE"), Conta.Message)
+        Assert.Equal(ConnectionState.Closed, Conta.Conn.State)
         Return File.ReadAllText(Path.Combine(Amb.Pasta, "Teste.prn"))
     End Function
 
@@ -42,6 +45,7 @@ Public Class ImpressaoTests
             Dim Pedido As New clsImpPedidoDos(Amb.Ligacao, Amb.Pasta)
             Pedido.AppUso = Comando(Amb)
             Assert.True(Pedido.ImprimePedido("COZINHA", 1, "SOPA", "Sopa do Dia", "Sem sal", Mesa(Amb, "M05"), 2, Id))
+            Assert.True(Pedido.Ok)
             Assert.Empty(d.Mensagens)
             Dim Talao As String = File.ReadAllText(Path.Combine(Amb.Pasta, "Cozinha.prn"))
             Assert.Contains("ANULAR Mesa 5", Talao)
@@ -54,7 +58,37 @@ Public Class ImpressaoTests
             ' a model with no files prints nothing and answers False
             File.Delete(Path.Combine(Amb.Pasta, "Cozinha.prn"))
             Assert.False(Pedido.ImprimePedido("NENHUM", 0, "SOPA", "Sopa do Dia", "", Mesa(Amb, "M05"), 1, 0))
+            Assert.False(Pedido.Ok)
             Assert.Empty(Directory.GetFiles(Amb.Pasta, "*.prn"))
+            ' each slip gives its connection back: the one of the pool serves the next slip
+            Dim Unica As New clsImpPedidoDos(Amb.LigacaoUnica, Amb.Pasta)
+            Unica.AppUso = Pedido.AppUso
+            Assert.True(Unica.ImprimePedido("COZINHA", 0, "SOPA", "Sopa do Dia", "", Mesa(Amb, "M05"), 1, 0))
+            Assert.True(Unica.ImprimePedido("COZINHA", 0, "SOPA", "Sopa do Dia", "", Mesa(Amb, "M05"), 1, 0))
+            ' a database that cannot be reached answers False with the reason
+            Dim SemBase As New clsImpPedidoDos(SemServidor, Amb.Pasta)
+            Assert.False(SemBase.ImprimePedido("COZINHA", 0, "SOPA", "", "", Mesa(Amb, "M05"), 1, 0))
+            Assert.NotEmpty(SemBase.Message)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ImprimePedidoGlobal_LocalSemModeloOuSemBase_FalhaSemMarcarAsLinhas()
+        Using Amb As New Ambiente(), d As New Dialogos
+            ' a coffee for the bar and a cake for location 3, which has no model
+            Amb.Executar("INSERT INTO MesaPedidoLinha (CodMesa, RefArtLinPM, QtArtLinPM, PvpArtLinPM, DescLinPM, L1ImpLinPM, StatusLinPM) VALUES ('M05', 'CAFE', 1, 0.70, 'Cafe', 2, 1), ('M05', 'BOLO', 1, 3.20, 'Bolo', 3, 1)")
+            Dim Pedido As New clsImpPedidoDos(Amb.LigacaoUnica, Amb.Pasta)
+            Pedido.AppUso = Comando(Amb)
+            Pedido.AppInfo = Amb.Info()
+            Assert.False(Pedido.ImprimePedidoGlobal(Mesa(Amb, "M05")))
+            Assert.DoesNotContain("Bolo", File.ReadAllText(Path.Combine(Amb.Pasta, "Bar.prn")))
+            Assert.Equal(2, Amb.Linhas("SELECT * FROM MesaPedidoLinha WHERE CodMesa = 'M05' AND StatusLinPM = 1").Count)
+            ' without the cake the order prints, then finds nothing left, on the pool's one connection
+            Amb.Executar("DELETE FROM MesaPedidoLinha WHERE RefArtLinPM = 'BOLO'")
+            Assert.True(Pedido.ImprimePedidoGlobal(Mesa(Amb, "M05")))
+            Assert.Empty(Amb.Linhas("SELECT * FROM MesaPedidoLinha WHERE CodMesa = 'M05' AND StatusLinPM = 1"))
+            Assert.True(Pedido.ImprimePedidoGlobal(Mesa(Amb, "M05")))
+            Assert.False(New clsImpPedidoDos(SemServidor, Amb.Pasta).ImprimePedidoGlobal(Mesa(Amb, "M05")))
         End Using
     End Sub
 
