@@ -111,8 +111,8 @@ Public Class ClsConta
             Next
             ' Shrinking by one drops the last element, which the shift has already copied down.
             ReDim Preserve Linhas(NumeroLinhas - 1)
+            Remove = True
         End If
-        Remove = True
     End Function
     Public Function GetItem(ByVal Index As Integer) As LinhasConta
         Dim A As LinhasConta
@@ -158,8 +158,8 @@ Public Class ClsConta
                 Dados(i) = Dados(i + 1)
             Next
             ReDim Preserve Dados(NumeroLinhasConta - 1)
+            RemoveConta = True
         End If
-        RemoveConta = True
     End Function
     Public Function LoadConta(ByVal MesaActual As String) As Boolean
         Dim Linha As LinhasConta
@@ -314,6 +314,7 @@ Public Class ClsConta
             Cnn.Close()
             RegistarPedido = True
         Catch ex As SqlException
+            Cnn.Close()
             MsgBox("Falha ao registar pedido:" & ex.Message)
             RegistarPedido = False
             Exit Function
@@ -362,6 +363,7 @@ Public Class ClsConta
             Cnn.Close()
             ImprimirTicket = True
         Catch ex As SqlException
+            Cnn.Close()
             MsgBox("Falha ao registar pedido:" & ex.Message)
             ImprimirTicket = False
             Exit Function

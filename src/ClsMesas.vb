@@ -140,6 +140,7 @@ Public Class ClsMesas
 
         Catch ex As Exception
             m_Message = "Falha ao abrir ligação."
+            m_Ok = False
             Return False
         End Try
 
@@ -250,6 +251,8 @@ Public Class ClsMesas
             CarregaInformacaoMesas = False
 
         End Try
+        If Not fs Is Nothing Then fs.Close()
+        oConn.Close()
 
         ' Keeps the Ok property in step with the return value, including after an exception.
         m_Ok = CarregaInformacaoMesas

@@ -282,6 +282,8 @@ Public Class ClsProdutos
             CarregaInformacao = False
 
         End Try
+        If Not fsDadosProduto Is Nothing Then fsDadosProduto.Close()
+        sIniConexao.Close()
         ' Ok always mirrors the final result, whichever branch ended the load.
         m_Ok = CarregaInformacao
         Exit Function

@@ -145,6 +145,8 @@ Public Class frmMesas
                 iTopOffset = 0  'Margem inferior
                 iHeight = Me.DonoMesas.Height - iTopOffset - (.MesaLin - 1) * iMargemY
                 iHeight = iHeight \ .MesaLin
+                ' A second showing builds the grid again, so the previous one goes first.
+                Me.DonoMesas.Controls.Clear()
                 ' Panels are added row by row, so a panel's index in DonoMesas.Controls is (iLin -
                 ' 1) * MesaCol + (iCol - 1). MostraPaginaMesas and Mesa_Click depend on that
                 ' order.
@@ -259,6 +261,7 @@ Public Class frmMesas
             DbUseOk = True
         Catch exc As System.Exception
             Me.Botao_Usr.Text = "FALHA NA LIGAÇÃO"
+            Me.Barra.Visible = False
         End Try
         If DbUseOk Then
             With Me

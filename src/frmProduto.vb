@@ -137,7 +137,7 @@ Public Class frmProduto
             Dim EspacoLargura As Integer, EspacoAltura As Integer
             Dim vlin As Integer, VCol As Integer
 
-            EspacoLargura = Me.DonoProduto.Width - (.ProdutoLin - 1) * 2
+            EspacoLargura = Me.DonoProduto.Width - (.ProdutoCol - 1) * 2
             Largura = EspacoLargura \ .ProdutoCol
 
             Desvioy = 0
@@ -145,6 +145,8 @@ Public Class frmProduto
             ' 43 per button.
             EspacoAltura = Me.DonoProduto.Height - Desvioy - (.ProdutoLin - 1) * 2
             Altura = EspacoAltura \ .ProdutoLin
+            ' A second showing builds the buttons again, so the previous ones go first.
+            Me.DonoProduto.Controls.Clear()
 
             For vlin = 1 To .ProdutoLin
                 For VCol = 1 To .ProdutoCol

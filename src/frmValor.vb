@@ -332,8 +332,8 @@ Public Class frmValor
             m_Visor = ""
         Else
             ' The key is labelled "," but a "." is appended, so StrValor always carries a dot as
-            ' separator.
-            m_Visor = Me.m_Visor + "."
+            ' separator, once.
+            If Not m_Visor.Contains(".") Then m_Visor = Me.m_Visor + "."
         End If
         If Pwd Then
             ' The mask shows at most 20 asterisks; StrValor still holds every digit typed past

@@ -8,14 +8,14 @@ Imports PridaLor.Cyraren.RotinasBase
 Public Class DadosTests
 
     Private Shared Function Mesas(ByVal Amb As Ambiente) As ClsMesas
-        Dim m As New ClsMesas(Amb.Ligacao, Amb.Pasta)
+        Dim m As New ClsMesas(Amb.LigacaoUnica, Amb.Pasta)
         Assert.True(m.CarregaInformacaoMesas(6, "CFGME.txt"), m.Message)
         Return m
     End Function
 
     Private Shared Function Produtos(ByVal Amb As Ambiente, ByVal ParamArray Posto() As String) As ClsProdutos
         File.WriteAllLines(Path.Combine(Amb.Pasta, "P.txt"), {"PR_LIN=3", "PR_COL=2"}.Concat(Posto))
-        Dim p As New ClsProdutos(Amb.Ligacao, Amb.Pasta)
+        Dim p As New ClsProdutos(Amb.LigacaoUnica, Amb.Pasta)
         Assert.True(p.CarregaInformacao(Amb.Info("P.txt"), "CFGTX.txt"), p.Message)
         Return p
     End Function
@@ -41,6 +41,8 @@ Public Class DadosTests
             Assert.Equal(2, m.GetMesa(7).Pagina)
             Assert.Equal("Balcao 1", m.GetMesa(9).Descricao)
             Assert.Equal(TiposPrecosToqueSeguro.Pvp2, m.GetMesa(9).Preco)
+            ' the load gives its connection back, so the one of the pool serves the next load
+            Assert.Equal(10, Mesas(Amb).MesasNumero)
         End Using
     End Sub
 
@@ -145,13 +147,14 @@ Public Class DadosTests
     Public Sub Utilizadores_SoOsPermitidosComASenhaDesencriptada()
         Using Amb As New Ambiente()
             Amb.Executar("INSERT INTO USERS (CODUSR, NomeUsr, CtrlUsr, PwdUsr, Permissoes) VALUES ('MAU', 'Mau', 'M1', 'danificada', '" & New String("1"c, 320) & "')")
-            Dim u As New ClsGereUsers(Amb.Ligacao)
+            Dim u As New ClsGereUsers(Amb.LigacaoUnica)
             Assert.True(u.Status)
             Assert.Equal(1, u.Count)
             Assert.Equal("ANA", u.CodigoUser(0))
             Assert.Equal("1234", u.SenhaUser(0))
             Assert.Equal("Rui Costa", u.NomeUser(1))
             Assert.Equal("", u.CodigoUser(2))
+            Assert.True(New ClsGereUsers(Amb.LigacaoUnica).Status)
         End Using
     End Sub
 
@@ -209,6 +212,7 @@ Public Class DadosTests
             Assert.Contains("Login failed for user 'sa'", Erro.Message)
             Dim c As New clsComandoPDA(Amb.Ligacao)
             Assert.Equal("Falha na abertura da ligação.", c.Mensagem)
+            Assert.Equal("Falha ao abrir ligação.", New ClsGereUsers(Amb.Ligacao).Message)
         End Using
     End Sub
 

@@ -126,6 +126,7 @@ Public Class EcransTests
             d.Responder(Of frmConta)(Sub(f) f.Bt_Mesa.PerformClick())
             d.Responder(Of frmMesas)(Sub(f)
                                          Cores.Add(f.DonoMesas.Controls(0).BackColor)
+                                         Textos.Add(f.DonoMesas.Controls.Count.ToString())
                                          f.AppMesas.Operacional = False
                                          BotaoMesa(f, 1).PerformClick()
                                          f.Botao_Usr.PerformClick()
@@ -135,7 +136,8 @@ Public Class EcransTests
             Assert.Equal(0, d.Pendentes)
             ' free, occupied (Mesa 2), blocked (Mesa 4), then the current table
             Assert.Equal({Cores(0), Drawing.Color.Blue, Drawing.Color.Red, Drawing.Color.White}, Cores.Skip(1))
-            Assert.Equal({"MESA 7/False/SALA", "MESA:BALCAO 1"}, Textos)
+            ' shown again, the grid keeps its 6 places
+            Assert.Equal({"MESA 7/False/SALA", "MESA:BALCAO 1", "6"}, Textos)
             Assert.Equal("COMANDO NÃO AUTORIZADO" & Chr(13) & "Contacte o Seu Fornecedor", d.Mensagens.Single())
             Assert.Equal(OperacoesUser.Utilizador, Base.ExitCode)
         End Using
@@ -195,7 +197,10 @@ Public Class EcransTests
                                          Vistos.Add(f.ViewPend.Items(0).Text & "/" & f.LblTotal.Text)
                                          f.Bt_Produto.PerformClick()
                                      End Sub)
-            d.Responder(Of frmProduto)(Sub(f) f.Botao_Conta.PerformClick())
+            d.Responder(Of frmProduto)(Sub(f)
+                                           Vistos.Add(f.DonoProduto.Controls.Count.ToString())
+                                           f.Botao_Conta.PerformClick()
+                                       End Sub)
             d.Responder(Of frmConta)(Sub(f)
                                          Esperar(f)
                                          Vistos.Add(f.ViewPend.Items.Count.ToString())
@@ -204,7 +209,8 @@ Public Class EcransTests
             P.Base().ShowDialog()
             Assert.Equal(0, d.Pendentes)
             ' Mesa 2 holds 1.40 + 11.30; CAFE 0.70 and SUMO 2.00 wait to be registered
-            Assert.Equal({"2/2/15.40 €/False", "SUMO/14.70 €", "1"}, Vistos)
+            ' shown again, the products keep their 6 buttons
+            Assert.Equal({"2/2/15.40 €/False", "SUMO/14.70 €", "6", "1"}, Vistos)
         End Using
     End Sub
 

@@ -26,6 +26,7 @@ Public Class ClsGereUsers
             Conn.Open()
             m_Status = True
             Me.PreencherArrayUsers()
+            Conn.Close()
         Catch ex As Exception
             m_Status = False
             m_Message = "Falha ao abrir ligação."

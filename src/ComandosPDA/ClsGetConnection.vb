@@ -335,6 +335,7 @@ Public Class ClsGetConnection
             ' call opens the file with FileMode.Create and rewrites it with only the connection
             ' keys.
             MsgBox(ex.Message)
+            If Not fstream Is Nothing Then fstream.Close()
             'criar novo
             m_MsgErro = "Foi criado um novo ficheiro (" & m_Path & ")"
             Return CriarFicheiro(sFile)

@@ -481,6 +481,7 @@ Namespace ComandosPDA
                 ' Settings read before the failure keep their new values. Only Ok and Message
                 ' report that loading did not finish.
                 m_Message = "CONFIGURAÇÕES:" & EX.Message
+                If Not R Is Nothing Then R.Close()
                 Me.m_Ok = False
             End Try
             Return Me.m_Ok
