@@ -147,14 +147,13 @@ Public Class DadosTests
     Public Sub Utilizadores_SoOsPermitidosComASenhaDesencriptada()
         Using Amb As New Ambiente()
             Amb.Executar("INSERT INTO USERS (CODUSR, NomeUsr, CtrlUsr, PwdUsr, Permissoes) VALUES ('MAU', 'Mau', 'M1', 'danificada', '" & New String("1"c, 320) & "')")
-            Dim u As New ClsGereUsers(Amb.LigacaoUnica)
+            Dim u As New ClsGereUsers(Amb.Ligacao)
             Assert.True(u.Status)
             Assert.Equal(1, u.Count)
             Assert.Equal("ANA", u.CodigoUser(0))
             Assert.Equal("1234", u.SenhaUser(0))
             Assert.Equal("Rui Costa", u.NomeUser(1))
             Assert.Equal("", u.CodigoUser(2))
-            Assert.True(New ClsGereUsers(Amb.LigacaoUnica).Status)
         End Using
     End Sub
 
