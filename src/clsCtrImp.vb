@@ -401,10 +401,10 @@ L0:
     Public Function LoadImpressora(ByRef sModelo As String) As Boolean
 
         Dim fs As FileStream
-        Dim ntamanhoString As Integer
+        Dim nPos As Integer
         Dim bOk As Boolean
         Dim sCfgImp As String
-        Dim striparchitecture As StreamReader
+        Dim sr As StreamReader
         Dim Param, sChave, sConteudo As String
 
         Try
@@ -419,24 +419,24 @@ L0:
             'Abre o arquivo
             fs = New FileStream(sCfgImp, FileMode.Open, FileAccess.Read, FileShare.Read)
             'Ler o arquivo...
-            striparchitecture = New StreamReader(fs)
+            sr = New StreamReader(fs)
 
-            striparchitecture.BaseStream.Seek(0, SeekOrigin.Begin)
+            sr.BaseStream.Seek(0, SeekOrigin.Begin)
 
-            While (striparchitecture.Peek() > -1)
+            While (sr.Peek() > -1)
 
-                Param = striparchitecture.ReadLine
+                Param = sr.ReadLine
                 ' Both key and value are trimmed, so this padding never shows up in stored values.
                 Param = Param + Space(20)
 
                 ' Lines without "=" and lines that start with "=" are skipped. Keys match
                 ' case-insensitively, but values keep their case.
-                ntamanhoString = Param.IndexOf("=")
+                nPos = Param.IndexOf("=")
 
-                If (ntamanhoString > 0) Then
+                If (nPos > 0) Then
 
-                    sChave = Param.Substring(0, ntamanhoString).Trim()
-                    sConteudo = Param.Substring(ntamanhoString + 1).Trim()
+                    sChave = Param.Substring(0, nPos).Trim()
+                    sConteudo = Param.Substring(nPos + 1).Trim()
                     ' Unknown keys are ignored. If a key repeats, the last occurrence wins.
                     Select Case UCase(sChave)
 
