@@ -266,11 +266,11 @@ Public Class ClsMesas
     ''' </summary>
     Private Function MesaExistetabela(ByVal Codigo As String, ByRef Item As ListaMesas, ByRef Conn As SqlConnection) As Boolean
 
-        Dim cmdAsSqlCommand As New SqlCommand
-        Dim sqlDtrAsSqlDataReader As SqlDataReader
+        Dim cmd As New SqlCommand
+        Dim dr As SqlDataReader
         Dim StrSQL As String
-        Dim RAsSqlException As SqlException
-        Dim RAsDataException As DataException
+        Dim exSql As SqlException
+        Dim exDados As DataException
         Dim Retorno As Boolean
 
         ' ISNULL makes tables without a location count as active. The join with MesaPedidoLinha
@@ -287,7 +287,7 @@ Public Class ClsMesas
 
         Try
 
-            With cmdAsSqlCommand
+            With cmd
 
                 .Connection = Conn
                 .CommandText = StrSQL
@@ -296,16 +296,16 @@ Public Class ClsMesas
 
             End With
 
-            sqlDtrAsSqlDataReader = cmdAsSqlCommand.ExecuteReader
+            dr = cmd.ExecuteReader
 
             Retorno = True
 
             m_Ok = True
 
-        Catch RAsSqlException
+        Catch exSql
 
             Retorno = False
-            m_Message = "Pesquisa Mesa[" & Item.Codigo & "]" & RAsSqlException.Message
+            m_Message = "Pesquisa Mesa[" & Item.Codigo & "]" & exSql.Message
             m_Ok = False
             MsgBox(m_Message)
 
@@ -317,26 +317,26 @@ Public Class ClsMesas
 
                 Retorno = False
 
-                While sqlDtrAsSqlDataReader.Read
+                While dr.Read
 
                     ' With several rows the last one decides. Item is ByRef, so the description
                     ' and abbreviation go back to the caller.
-                    Retorno = (CInt(sqlDtrAsSqlDataReader.GetValue(sqlDtrAsSqlDataReader.GetOrdinal("LocalActivo"))) = 1)
+                    Retorno = (CInt(dr.GetValue(dr.GetOrdinal("LocalActivo"))) = 1)
 
-                    Item.Descricao = CStr(sqlDtrAsSqlDataReader.GetValue(sqlDtrAsSqlDataReader.GetOrdinal("DescMesa")))
-                    Item.Abreviatura = CStr(sqlDtrAsSqlDataReader.GetValue(sqlDtrAsSqlDataReader.GetOrdinal("AbrevMesa")))
+                    Item.Descricao = CStr(dr.GetValue(dr.GetOrdinal("DescMesa")))
+                    Item.Abreviatura = CStr(dr.GetValue(dr.GetOrdinal("AbrevMesa")))
 
                     RaiseEvent Executou(Codigo)
                 End While
 
-                sqlDtrAsSqlDataReader.Close()
+                dr.Close()
 
-            Catch RAsDataException
+            Catch exDados
 
                 m_Ok = False
-                m_Message = "Ler Mesa[" & Item.Codigo & "]" & RAsDataException.Message
+                m_Message = "Ler Mesa[" & Item.Codigo & "]" & exDados.Message
 
-                sqlDtrAsSqlDataReader.Close()
+                dr.Close()
             End Try
 
         End If
@@ -373,7 +373,7 @@ Public Class ClsMesas
 
         Dim cmdUpdSQLCmd As SqlCommand
         Dim StrSQL As String
-        Dim RAsSqlException As SqlException
+        Dim exSql As SqlException
         Dim Codigo As String
 
 
@@ -392,8 +392,8 @@ Public Class ClsMesas
 
             MesaOcupada = (cmdUpdSQLCmd.ExecuteNonQuery > 0)
 
-        Catch RAsSqlException
-            MsgBox("Mesa Ocupada:" & RAsSqlException.Message)
+        Catch exSql
+            MsgBox("Mesa Ocupada:" & exSql.Message)
             ' On a SQL error the table is reported as occupied.
             MesaOcupada = True
         End Try
@@ -403,7 +403,7 @@ Public Class ClsMesas
 
         Dim cmdUpdSQLCmd As SqlCommand
         Dim StrSQL As String
-        Dim RAsSqlException As SqlException
+        Dim exSql As SqlException
         Dim Codigo As String
         Codigo = GetMesa(Index).Codigo
 
@@ -419,8 +419,8 @@ Public Class ClsMesas
 
             MesaBloqueada = (cmdUpdSQLCmd.ExecuteNonQuery > 0)
 
-        Catch RAsSqlException
-            MsgBox("Mesa Bloqueada:" & RAsSqlException.Message)
+        Catch exSql
+            MsgBox("Mesa Bloqueada:" & exSql.Message)
             ' On a SQL error the table is reported as not blocked.
             MesaBloqueada = False
         End Try
