@@ -134,7 +134,7 @@ Public Class ClsProdutos
 
 #End Region
 
-    '  #2  Carrega informação da Base de dados para uma lista 
+    ' Carrega informação da Base de dados para uma lista
     Public Function CarregaInformacao(ByVal AppInfo As PridaLor.ComandosPDA.clsDadosApp, ByVal NomeCfg As String) As Boolean
 
         Dim PROBLEM As Boolean
@@ -142,18 +142,17 @@ Public Class ClsProdutos
         Dim fsDadosProduto As System.IO.FileStream
         Dim Entrada As String
         Dim sGrupo As String
-        Dim MaxProdutos As Integer
         Dim PaginaDados As System.IO.StreamReader
         Dim I As Integer
-        Dim sIniConexao As SqlConnection
+        Dim oConn As SqlConnection
         Dim PaginaCounter As Integer
         'Abrir ligação 
-        sIniConexao = New SqlConnection(Me.m_sConnect)
+        oConn = New SqlConnection(Me.m_sConnect)
 
         Try
             ' If the connection cannot be opened, the method returns False before the file is
             ' touched, and the cause is left in Message.
-            sIniConexao.Open()
+            oConn.Open()
             m_Ok = True
             m_Message = ""
 
@@ -213,7 +212,7 @@ Public Class ClsProdutos
                 End With
 
                 RaiseEvent Leitura(i, ProdutoVar.Codigo)
-                If ProdutoExisteTabela(ProdutoVar, sIniConexao) Then
+                If ProdutoExisteTabela(ProdutoVar, oConn) Then
                     RaiseEvent Leitura(i, ProdutoVar.Codigo & "(R)")
                     ' Adiciona um registo à coleção de produtos
                     ReDim Preserve Produtos(ProdutosNumero + 1)
@@ -283,7 +282,7 @@ Public Class ClsProdutos
 
         End Try
         If Not fsDadosProduto Is Nothing Then fsDadosProduto.Close()
-        sIniConexao.Close()
+        oConn.Close()
         ' Ok always mirrors the final result, whichever branch ended the load.
         m_Ok = CarregaInformacao
         Exit Function
@@ -344,7 +343,7 @@ Public Class ClsProdutos
                     ' Only notes starting with ">" become the option list, without the marker:
                     ' ">Sem gelo" gives "Sem gelo". Any other note gives an empty list.
                     If (sNota.Length > 0) Then
-                        If (sNota.Substring(0, 1) = (">")) Then
+                        If (sNota.Substring(0, 1) = ">") Then
                             sNota = sNota.Substring(1)
                         Else
                             sNota = ""
@@ -375,24 +374,24 @@ Public Class ClsProdutos
                     ' percentage, so 23 is passed as 0.23, and the result is rounded to 2
                     ' decimals.
                     If Not Res(1) Then
-                        Item.Pvp1 = Math.Round((Item.Pvp1 + PridaLor.Cyraren.RotinasBase.GlobaisGerais.CalculoIva(False, Item.Pvp1, CDec(Item.TxIVA) * 0.01, 2)), 2)
+                        Item.Pvp1 = Math.Round((Item.Pvp1 + PridaLor.Cyraren.RotinasBase.GlobaisGerais.CalculoIva(False, Item.Pvp1, Item.TxIVA * 0.01, 2)), 2)
                     End If
 
                     If Not Res(2) Then
-                        Item.Pvp2 = Math.Round((Item.Pvp2 + PridaLor.Cyraren.RotinasBase.GlobaisGerais.CalculoIva(False, Item.Pvp2, CDec(Item.TxIVA) * 0.01, 2)), 2)
+                        Item.Pvp2 = Math.Round((Item.Pvp2 + PridaLor.Cyraren.RotinasBase.GlobaisGerais.CalculoIva(False, Item.Pvp2, Item.TxIVA * 0.01, 2)), 2)
                     End If
 
                     If Not Res(3) Then
-                        Item.Pvp3 = Math.Round((Item.Pvp3 + PridaLor.Cyraren.RotinasBase.GlobaisGerais.CalculoIva(False, Item.Pvp3, CDec(Item.TxIVA) * 0.01, 2)), 2)
+                        Item.Pvp3 = Math.Round((Item.Pvp3 + PridaLor.Cyraren.RotinasBase.GlobaisGerais.CalculoIva(False, Item.Pvp3, Item.TxIVA * 0.01, 2)), 2)
                     End If
 
                     If Not Res(4) Then
-                        Item.Pvp4 = Math.Round((Item.Pvp4 + PridaLor.Cyraren.RotinasBase.GlobaisGerais.CalculoIva(False, Item.Pvp4, CDec(Item.TxIVA) * 0.01, 2)), 2)
+                        Item.Pvp4 = Math.Round((Item.Pvp4 + PridaLor.Cyraren.RotinasBase.GlobaisGerais.CalculoIva(False, Item.Pvp4, Item.TxIVA * 0.01, 2)), 2)
                     End If
 
                     ' PMC and PUC always get tax added, whatever the PvpIvaInc flags say.
-                    Item.PMC = Math.Round((Item.PMC + PridaLor.Cyraren.RotinasBase.GlobaisGerais.CalculoIva(False, Item.PMC, CDec(Item.TxIVA) * 0.01, 2)), 2)
-                    Item.PUC = Math.Round((Item.PUC + PridaLor.Cyraren.RotinasBase.GlobaisGerais.CalculoIva(False, Item.PUC, CDec(Item.TxIVA) * 0.01, 2)), 2)
+                    Item.PMC = Math.Round((Item.PMC + PridaLor.Cyraren.RotinasBase.GlobaisGerais.CalculoIva(False, Item.PMC, Item.TxIVA * 0.01, 2)), 2)
+                    Item.PUC = Math.Round((Item.PUC + PridaLor.Cyraren.RotinasBase.GlobaisGerais.CalculoIva(False, Item.PUC, Item.TxIVA * 0.01, 2)), 2)
                     RaiseEvent Executou(Item.Codigo & ":" & Item.Pvp1.ToString)
                     RaiseEvent Executou(Item.Codigo)
 
