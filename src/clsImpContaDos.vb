@@ -54,7 +54,7 @@ Friend Class clsImpContaDos
 		Public Function Total() As Decimal
             ' Each line is rounded to 2 decimals on its own, and TotalDoc adds these rounded
             ' values. For example, 3 × 1.333 = 3.999 gives 4.00.
-            Total = System.Math.Round(CDec(Pvp * Qt), 2)
+            Total = System.Math.Round(Pvp * Qt, 2)
 		End Function
 	End Structure
 	
@@ -203,8 +203,6 @@ Friend Class clsImpContaDos
     ''' </summary>
     Public Function EnviarMsgImprimirConta(ByVal sConnect As String, ByVal MesaEntrada As String, ByVal PdaID As Long, ByVal CodigoServer As String)
         Dim comm As New SqlCommand
-        Dim var() As String
-        Dim Counter As Integer = 1
         Dim strSQL As String
         Dim Conn As New SqlClient.SqlConnection(sConnect)
 
@@ -266,10 +264,8 @@ Friend Class clsImpContaDos
 	Public Function ImprimirConta( ByVal sConnect As String, ByVal Item As PridaLor.ComandosPDA.ListaMesas, ByVal Modelo As String) As Boolean
 
         Dim comm As New SqlCommand
-        Dim var() As String
         Dim Counter As Integer
         Dim strSQL As String
-        Dim Result As Boolean
         Dim nQt As Integer
         Dim Rs As SqlDataReader
         Dim LinhaCFG As String
@@ -455,10 +451,10 @@ Friend Class clsImpContaDos
 
 
                 Try
-                    DadosLinha.RefProduto = CStr("" & RS.GetValue(RS.GetOrdinal(("RefProduto")))).Trim
-                    DadosLinha.DescProduto = CStr("" & RS.GetValue(RS.GetOrdinal(("DescProduto")))).Trim
-                    DadosLinha.UnidProduto = CStr("" & RS.GetValue(RS.GetOrdinal(("UnidProduto")))).Trim
-                    DadosLinha.ObsLinha = CStr("" & RS.GetValue(RS.GetOrdinal(("ObsLinPM")))).Trim
+                    DadosLinha.RefProduto = ("" & RS.GetValue(RS.GetOrdinal("RefProduto"))).Trim
+                    DadosLinha.DescProduto = ("" & RS.GetValue(RS.GetOrdinal("DescProduto"))).Trim
+                    DadosLinha.UnidProduto = ("" & RS.GetValue(RS.GetOrdinal("UnidProduto"))).Trim
+                    DadosLinha.ObsLinha = ("" & RS.GetValue(RS.GetOrdinal("ObsLinPM"))).Trim
                     If DadosLinha.ObsLinha.Length > 0 Then
                         ' TextoLinha (field L05) joins the description and the observation with
                         ' "/", only when an observation exists.
@@ -468,9 +464,9 @@ Friend Class clsImpContaDos
                     End If
                     ' The reader values pass through a string and are converted implicitly to
                     ' Decimal.
-                    DadosLinha.Qt = "" & RS.GetValue(RS.GetOrdinal(("QtArtLinPM")))
-                    DadosLinha.Pvp = "" & RS.GetValue(RS.GetOrdinal(("PvpArtLinPM")))
-                    DadosLinha.TxIva = "" & RS.GetValue(RS.GetOrdinal(("TIVAProduto")))
+                    DadosLinha.Qt = "" & RS.GetValue(RS.GetOrdinal("QtArtLinPM"))
+                    DadosLinha.Pvp = "" & RS.GetValue(RS.GetOrdinal("PvpArtLinPM"))
+                    DadosLinha.TxIva = "" & RS.GetValue(RS.GetOrdinal("TIVAProduto"))
                     TotalDoc = TotalDoc + DadosLinha.Total
                 Catch oExc As DataException
                     m_Message = "Falha Ler Linha:" & oExc.Message
@@ -549,7 +545,6 @@ Friend Class clsImpContaDos
 
 	Private Function ImprimeCabPedido(ByVal RS As LinhaPedido) As Boolean
 		
-		Dim nLinha As Short
 		Dim Counter As Short
 		
 		Try
@@ -589,7 +584,6 @@ Friend Class clsImpContaDos
 	''' copied. Example: "Mesa «C01:E:5»!" gives "Mesa " + field + "!".
 	''' </summary>
 	Private Function PreencherLinhaDocumento(ByVal slinha As String, ByVal RS As LinhaPedido) As String
-		Dim sCodigo As String
 		
 		Dim k As Short
 		Dim j As Short
@@ -644,7 +638,6 @@ Friend Class clsImpContaDos
 		Dim strVarCampo As String
 		Dim strTipoAlinha As String
 		
-		Dim nDiv As Short
 		
 		Dim valCampo As ItemCampo
 		
