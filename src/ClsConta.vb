@@ -326,7 +326,6 @@ Public Class ClsConta
     ''' </summary>
     Public Function ImprimirTicket(ByVal PdaID As Int64, ByVal CodUser As String, ByVal CodigoServer As String) As Boolean
         Dim Command As New SqlCommand
-        Dim i As Integer = 1
         Dim SQl As String
         Dim Cnn As New SqlConnection(m_sConnect)
         Try
