@@ -214,7 +214,6 @@ Friend Class clsImpPedidoDos
         'Carregar o Modelo
         If Impressora.LoadImpressora(Modelo) Then
 
-            Modelo = Modelo
             nLinCab = 0
             nLinFim = 0
             nLinLin = 0
@@ -840,11 +839,11 @@ TrataErro:
                 lin.RefProduto = "" & rs.GetValue(rs.GetOrdinal("RefProduto"))
                 lin.DescProduto = "" & rs.GetValue(rs.GetOrdinal("DescProduto"))
                 lin.UnidProduto = "" & rs.GetValue(rs.GetOrdinal("UnidProduto"))
-                lin.Qt = ("" & rs.GetValue(rs.GetOrdinal("Quantidade")))
+                lin.Qt = "" & rs.GetValue(rs.GetOrdinal("Quantidade"))
                 lin.DescLinha = "" & rs.GetValue(rs.GetOrdinal("DescLinPM"))
                 lin.ObsLinha = "" & rs.GetValue(rs.GetOrdinal("ObsLinPM"))
 
-                Local = ("" & rs.GetValue(rs.GetOrdinal("LocalImp")))
+                Local = "" & rs.GetValue(rs.GetOrdinal("LocalImp"))
                 ' A new location closes the previous slip first. Its footer uses linAux, because
                 ' lin already holds the first row of the new location.
                 If Local <> LocalAux Then
