@@ -56,7 +56,7 @@ Public Class frmBase
 
 	Private Sub ArranqueForm()
 		Dim BeginState As OperacoesUser = OperacoesUser.Nenhum
-		Dim NCouCalls As Integer = 0
+		Dim NContaCalls As Integer = 0
 		m_ExitCode = OperacoesUser.Mesas
 		' Every branch sets m_ExitCode, so the loop ends only when a screen returns Saida or
 		' Utilizador. That value stays readable through ExitCode after Close.
@@ -76,17 +76,16 @@ Public Class frmBase
 						' mostrar o form
 						.ShowDialog()
 						Me.Refresh()
-						Dim m As ClsConta = Conta
 						' valores de saida do form
 						If .ExitCode = MesasSaidaForm.SelecionouMesa Then
 							AppInfo.Mesa = AppMesas.GetMesa(AppMesas.MesaActual).Codigo
 							' próxima janela, produtos
 							m_ExitCode = OperacoesUser.Produtos
-							' m is the same object as Conta, so choosing a table resets the shared
-							' bill for it.
-							m.JaMostrou = False
-							m.UserCodigo = AppComando.UserCodigo
-							m.PdaID = AppInfo.ID
+							' Conta is the bill the screens share, so choosing a table resets it for
+							' that table.
+							Conta.JaMostrou = False
+							Conta.UserCodigo = AppComando.UserCodigo
+							Conta.PdaID = AppInfo.ID
 						ElseIf .ExitCode = MesasSaidaForm.SelecionouUser Then
 							m_ExitCode = OperacoesUser.Utilizador
 						Else
@@ -118,7 +117,7 @@ Public Class frmBase
 					BeginState = OperacoesUser.Produtos
 				Case OperacoesUser.Conta
 					If SelConta Is Nothing Then SelConta = New frmConta(True)
-					NCouCalls += 1
+					NContaCalls += 1
 					With SelConta
 						.AppMesas = AppMesas
 						.Conta = Conta
@@ -135,7 +134,7 @@ Public Class frmBase
 							m_ExitCode = OperacoesUser.Produtos
 						Else
 							m_ExitCode = OperacoesUser.Mesas
-							NCouCalls = 0
+							NContaCalls = 0
 						End If
                     End With
 					BeginState = OperacoesUser.Conta
