@@ -72,7 +72,7 @@ Public Class frmUsers
     End Sub
 
 
-    Private Sub ListBox1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListaUsers.SelectedIndexChanged
+    Private Sub ListaUsers_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListaUsers.SelectedIndexChanged
         VBar.Value = ListaUsers.SelectedIndex
     End Sub
 
