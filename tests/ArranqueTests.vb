@@ -1,6 +1,6 @@
 Imports PridaLor
 
-''' <summary>Jobs 1 to 4: the start, the station, the terminal's settings and the import.</summary>
+''' <summary>The start, the station, the terminal's settings and the import.</summary>
 Public Class ArranqueTests
 
     Private Shared Function Abrir(ByVal Amb As Ambiente, ByVal d As Dialogos) As frmMain

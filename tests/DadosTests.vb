@@ -2,8 +2,8 @@ Imports PridaLor
 Imports PridaLor.Cyraren.RotinasBase
 
 ''' <summary>
-''' The classes that read and write the database (jobs 5 to 10), each against the stand-in over
-''' a fresh database of the shipped schema and sample rows.
+''' The classes that read and write the database (licence, device, users, tables, products and the
+''' bill), each against the stand-in over a fresh database of the shipped schema and sample rows.
 ''' </summary>
 Public Class DadosTests
 

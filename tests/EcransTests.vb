@@ -1,8 +1,9 @@
 Imports PridaLor
 
 ''' <summary>
-''' Jobs 8 to 13 through the screens that frmBase drives, on the sample data. The program's
-''' classes are made as frmMain makes them, without its licence and device step.
+''' Tables, products, the bill, the order, the bill's printing and the ticket through the screens
+''' that frmBase drives, on the sample data. The program's classes are made as frmMain makes them,
+''' without its licence and device step.
 ''' </summary>
 Public Class EcransTests
 

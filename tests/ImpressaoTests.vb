@@ -1,8 +1,8 @@
 Imports PridaLor
 
 ''' <summary>
-''' Jobs 12 and 14 through the printing classes as frmConta calls them, and the rules of the
-''' printer models and .pcf layouts.
+''' The bill and the single order slip through the printing classes as frmConta calls them, and
+''' the rules of the printer models and .pcf layouts.
 ''' </summary>
 Public Class ImpressaoTests
 
