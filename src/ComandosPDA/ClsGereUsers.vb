@@ -86,23 +86,23 @@ Public Class ClsGereUsers
     End Function
     Private Sub PreencherArrayUsers()
         Dim sSel As String
-        Dim Sql As SqlCommand
+        Dim Cmd As SqlCommand
         Dim DR As SqlDataReader
-        Dim DM As SqlException
+        Dim ExSql As SqlException
         Dim Ex As System.Exception
         Dim Dold As ClsSSCriptarOld
         Dim item As DadosUser
         ' Only users with '1' at character 313 of Permissoes (1-based in SQL) are loaded.
         sSel = "SELECT * FROM USERS  WHERE SUBSTRING(Permissoes,313,1)  = '1'"
-        Sql = New SqlCommand(sSel, Conn)
+        Cmd = New SqlCommand(sSel, Conn)
         Dold = New ClsSSCriptarOld
 
         Try
-            DR = Sql.ExecuteReader()
+            DR = Cmd.ExecuteReader()
             m_Status = True
-        Catch DM
+        Catch ExSql
             m_Status = False
-            m_Message = DM.Message
+            m_Message = ExSql.Message
         End Try
 
         If m_Status Then
